@@ -61,6 +61,39 @@ Module mdlChilkat
     Public ChilkatZIP_Unlocked As Boolean = False
     Public WithEvents ChilkatZIP As New Chilkat.Zip
 
+    Structure Chilkat_FTPDatei_struktur
+        Public Pathname As String
+        Public FullFileName As String
+        Public Filename As String
+        Public IsDirectory As Boolean
+        Public Permissions As String
+        Public LastWriteTime As DateTime
+        Public FileLength As Integer
+    End Structure
+
+    Structure Chilkat_FTPZugang_Struktur
+        Public FTP_Benutzername As String
+        Public FTP_Kennwort As String
+        Public FTP_Ordneradresse As String
+    End Structure
+
+    Structure Chilkat_SSHTunnel_Struktur
+        Public SSHTunnelHost As String
+        Public SSHTunnelPort As Integer
+        Public SSHTunnelUsername As String
+        Public SSHTunnelPassword As String
+        Public SSHTunnelRemotePort As Integer
+        Public SSHTunnelListenIP As String
+        Public SSHTunnelLocalPort As Integer
+    End Structure
+
+    Enum Chilkat_Upload_Result
+        success
+        [error]
+        existing
+        sourcenotfound
+    End Enum
+
     Sub ChilkatFTP_Removefile(ByVal FTPDateiname As String)
         ChilkatFTP.DeleteRemoteFile(FTPDateiname)
     End Sub
@@ -68,6 +101,35 @@ Module mdlChilkat
     Sub ChilkatFTP_Downloadfile(ByVal Quelldateiname As String, ByVal Zieldateiname As String)
         ChilkatFTP.GetFile(Quelldateiname, Zieldateiname)
     End Sub
+
+    '### Baut die FTP Verbindung mit den Einstellungen von ChilkatFTP (neu) auf. Rückgabe "" oder der Fehlertext.
+    Function ChilkatFtp_Verbindung_Aufbauen(ByVal ResetVerbindung As Boolean, ByVal FTPZugangsdaten As Chilkat_FTPZugang_Struktur) As String
+
+        If ResetVerbindung = True Then
+            If Not IsNothing(Protokoll) Then
+                Protokoll.WriteEntry("FTP Verbindung wird zunächst getrennt.", 10)
+            End If
+            ChilkatFTP_Verbindung_Trennen()
+        End If
+
+        If IsNothing(ChilkatFTP) Then
+            ChilkatFTP_Unlock_and_initialize()
+        End If
+
+        If Not String.IsNullOrEmpty(FTPZugangsdaten.FTP_Benutzername) Then
+            ChilkatFTP.Username = FTPZugangsdaten.FTP_Benutzername
+            ChilkatFTP.Password = FTPZugangsdaten.FTP_Kennwort
+        End If
+
+        If ChilkatFTP.Connect() Then
+            Return ""
+        End If
+        If Not IsNothing(Protokoll) Then
+            Protokoll.WriteErrorEntry("---Fehler beim Aufbau der FTP Verbindung: " & ChilkatFTP.LastErrorText)
+        End If
+        Return ChilkatFTP.LastErrorText
+
+    End Function
 
     Function ChilkatFTP_Verbindung_Trennen() As String
 
