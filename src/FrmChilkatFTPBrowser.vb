@@ -355,11 +355,12 @@ Public Class FrmChilkatFTPBrowser
 
         Dim ZielImOrdner As Boolean
         Try
-            ' The base path gets exactly one trailing backslash so that a sibling such as C:\TEMP2
-            ' does not count as inside C:\TEMP. A name like "..\x.txt" resolves to C:\x.txt, which
-            ' fails the StartsWith test and is rejected. If GetFullPath throws on invalid
-            ' characters, the download is rejected too.
-            Dim BasisPfad As String = System.IO.Path.GetFullPath(txtDownloadfolder.Text).TrimEnd("\"c, "/"c) & "\"
+            ' The base path gets exactly one trailing separator (a backslash on Windows, "/" under
+            ' Mono, as GetFullPath gives it) so that a sibling such as C:\TEMP2 does not count as
+            ' inside C:\TEMP. A name like "..\x.txt" resolves to C:\x.txt, which fails the
+            ' StartsWith test and is rejected. If GetFullPath throws on invalid characters, the
+            ' download is rejected too.
+            Dim BasisPfad As String = System.IO.Path.GetFullPath(txtDownloadfolder.Text).TrimEnd("\"c, "/"c) & System.IO.Path.DirectorySeparatorChar
             Dim ZielPfad As String = System.IO.Path.GetFullPath(DownloadPfad)
             ZielImOrdner = ZielPfad.StartsWith(BasisPfad, StringComparison.OrdinalIgnoreCase)
         Catch ex As Exception

@@ -51,7 +51,7 @@ Public Class Ftp2
             LastErrorText = "Connect: no hostname"
             Return False
         End If
-        Client = New FtpClient(Hostname, Username, Password, Port)
+        Client = New FtpClient(Hostname, If(Username = "", "anonymous", Username), Password, Port)
         With Client.Config
             .ConnectTimeout = Millisekunden(ConnectTimeout)
             .ReadTimeout = Millisekunden(IdleTimeoutMs)
@@ -62,11 +62,14 @@ Public Class Ftp2
             .ValidateAnyCertificate = True
             .SanitizeTraversal = False
         End With
+        Dim Uhr As Stopwatch = Stopwatch.StartNew()
         Try
             Client.Connect()
             Return True
         Catch ex As Exception
             ConnectFailReason = Fehlercode(ex)
+            ' FluentFTP reports a refused connection as a time-out too: it came before the time was up.
+            If ConnectFailReason = 6 AndAlso Uhr.ElapsedMilliseconds < Client.Config.ConnectTimeout Then ConnectFailReason = 7
             LastErrorText = If(ConnectFailReason = 301, "Login: ", "Connect: ") & Fehlertext(ex)
             Client.Dispose()
             Client = Nothing

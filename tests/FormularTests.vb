@@ -52,4 +52,118 @@ Public Class FormularTests
         Assert.Equal(CStr(Fenster.DGVFTPFiles.Rows(0).Cells(0).Value), Fenster.txtCurrentFile.Text)
         Assert.True(Fenster.cmdDownload.Enabled)
     End Sub
+
+    <Fact>
+    Sub Kennwort_zeigen_und_verbergen()
+        Assert.Equal("*"c, Fenster.txtFTPPASSWORD.PasswordChar)
+        Fenster.cmdShowPass.PerformClick()
+        Assert.Equal(ChrW(0), Fenster.txtFTPPASSWORD.PasswordChar)
+        Fenster.cmdShowPass.PerformClick()
+        Assert.Equal("*"c, Fenster.txtFTPPASSWORD.PasswordChar)
+    End Sub
+
+    <Theory>
+    <InlineData("", PortOhne, Kennwort, "empty hostname", "")>
+    <InlineData(Host, 2999, Kennwort, "Verbindung abgelehnt", "")>
+    <InlineData(Host, PortOhne, "falsch", "Benutzername oder Kennwort falsch", "Login:")>
+    Sub Fehlgeschlagene_Verbindung_zeigt_Grund(Hostname As String, Port As Integer, Passwort As String, Grund As String, Fehlertext As String)
+        Verbinden(Port, "ohne", True, Passwort)
+        Fenster.txtFTPHostname.Text = Hostname
+        Fenster.cmdVerbinden.PerformClick()
+        Assert.True(Fenster.lblMeldung.Visible)
+        Assert.StartsWith("Fehler beim Herstellen der FTP Verbindung", Fenster.lblMeldung.Text)
+        Assert.Contains(Grund, Fenster.lblMeldung.Text)
+        Assert.Contains(vbNewLine & vbNewLine & Fehlertext, Fenster.lblMeldung.Text)
+        Assert.Equal("nicht verbunden!", Fenster.ToolStripStatusVerbunden.Text)
+        Assert.True(Fenster.cmdVerbinden.Enabled)
+        Assert.False(Fenster.cmdDownload.Enabled)
+        Assert.Equal(10000, Fenster.Timer_Meldung.Interval)
+        Ereignis(Fenster.lblMeldung, "OnClick", EventArgs.Empty)
+        Assert.False(Fenster.lblMeldung.Visible)
+    End Sub
+
+    <Fact>
+    Sub Ordner_anklicken_listet_Dateien_und_Unterordner_einmal()
+        Verbinden(PortOhne, "ohne", True)
+        Dim Dokumente As TreeNode = Fenster.TVFTPFolder.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(k) k.Text = "dokumente")
+        For Klick = 1 To 2
+            Ereignis(Fenster.TVFTPFolder, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(Dokumente, MouseButtons.Left, 1, 0, 0))
+            Assert.Equal("/dokumente", Fenster.txtCurrentDir.Text)
+            Assert.Equal({"archiv"}, Dokumente.Nodes.Cast(Of TreeNode).Select(Function(k) k.Text).ToArray())
+            Assert.Equal("brief.txt", Fenster.DGVFTPFiles.Rows(0).Cells(0).Value)
+            Assert.Equal("1 Dateien im Ordner", Fenster.ToolStripStatusAnzahl.Text)
+        Next
+        Ereignis(Fenster.TVFTPFolder, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(Dokumente.Nodes(0), MouseButtons.Left, 1, 0, 0))
+        Assert.Equal("/dokumente/archiv", Fenster.txtCurrentDir.Text)
+        Assert.Equal("0 Dateien im Ordner", Fenster.ToolStripStatusAnzahl.Text)
+    End Sub
+
+    <Fact>
+    Sub Datei_waehlen_und_herunterladen()
+        Verbinden(PortOhne, "ohne", True)
+        Dim Ziel As String = NeuerOrdner()
+        Fenster.txtDownloadfolder.Text = Ziel
+        Dim Zeile As Integer = Fenster.DGVFTPFiles.Rows.Cast(Of DataGridViewRow).First(Function(z) CStr(z.Cells(0).Value) = "daten.bin").Index
+        Ereignis(Fenster.DGVFTPFiles, "OnCellClick", New DataGridViewCellEventArgs(0, Zeile))
+        Assert.Equal("daten.bin", Fenster.txtCurrentFile.Text)
+        Fenster.cmdDownload.PerformClick()
+        Assert.Equal(File.ReadAllBytes(Path.Combine(Serverordner, "daten.bin")), File.ReadAllBytes(Path.Combine(Ziel, "daten.bin")))
+        Assert.DoesNotContain("Fehler", Fenster.lblMeldung.Text)
+
+        Zeile = Fenster.DGVFTPFiles.Rows.Cast(Of DataGridViewRow).First(Function(z) CStr(z.Cells(0).Value) = "liesmich.txt").Index
+        Ereignis(Fenster.DGVFTPFiles, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, Zeile))
+        Assert.Equal("Hallo vom FTP Server" & vbLf, File.ReadAllText(Path.Combine(Ziel, "liesmich.txt")))
+    End Sub
+
+    <Theory>
+    <InlineData("", "", "Keine Datei ausgewählt.")>
+    <InlineData("liesmich.txt", "fehlt", "existiert nicht!")>
+    <InlineData("..\x.txt", "", "Ungültiger Dateiname:")>
+    <InlineData("fehlt.txt", "", "Fehler: ")>
+    Sub Herunterladen_Fehler_zeigt_Meldung(Datei As String, Unterordner As String, Text As String)
+        Verbinden(PortOhne, "ohne", True)
+        Dim Ziel As String = NeuerOrdner()
+        Fenster.txtDownloadfolder.Text = Path.Combine(Ziel, Unterordner)
+        Fenster.txtCurrentFile.Text = Datei
+        Fenster.cmdDownload.PerformClick()
+        Assert.True(Fenster.lblMeldung.Visible)
+        Assert.Contains(Text, Fenster.lblMeldung.Text)
+        Assert.Equal(4000, Fenster.Timer_Meldung.Interval)
+        Assert.Empty(Directory.GetFileSystemEntries(Path.GetDirectoryName(Ziel), Path.GetFileName(Ziel) & "*", SearchOption.AllDirectories).Where(Function(e) File.Exists(e)))
+        Assert.False(File.Exists(Path.Combine(Path.GetDirectoryName(Ziel), "x.txt")))
+    End Sub
+
+    ' An empty folder field makes Process.Start fail, through the button and the double-click alike.
+    <Fact>
+    Sub Downloadordner_oeffnen_Fehler_zeigt_Meldung()
+        Fenster.txtDownloadfolder.Text = ""
+        Fenster.cmdOpenFolder.PerformClick()
+        Assert.True(Fenster.lblMeldung.Visible)
+        Assert.Equal("Ordner konnte nicht geöffnet werden!", Fenster.lblMeldung.Text)
+        Assert.Equal(4000, Fenster.Timer_Meldung.Interval)
+        Ereignis(Fenster.lblMeldung, "OnClick", EventArgs.Empty)
+        Ereignis(Fenster.txtDownloadfolder, "OnMouseDoubleClick", New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0))
+        Assert.True(Fenster.lblMeldung.Visible)
+    End Sub
+
+    ' The dialog opens preset to the field's folder, and OK puts its choice into the field.
+    <Fact>
+    Sub Downloadordner_waehlen()
+        Dim Ziel As String = NeuerOrdner()
+        Fenster.txtDownloadfolder.Text = Ziel
+        Dim Knopfdruck As New Timer With {.Interval = 300}
+        Dim Titel As String = ""
+        AddHandler Knopfdruck.Tick, Sub()
+                                        Dim Dialog As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f IsNot Fenster)
+                                        If Dialog Is Nothing Then Exit Sub
+                                        Knopfdruck.Stop()
+                                        Titel = Dialog.Text
+                                        Fenster.txtDownloadfolder.Text = ""
+                                        Dialog.AcceptButton.PerformClick()
+                                    End Sub
+        Knopfdruck.Start()
+        Fenster.cmdDownloadfolder.PerformClick()
+        Assert.Equal("Browse For Folder", Titel)
+        Assert.Equal(Ziel, Fenster.txtDownloadfolder.Text)
+    End Sub
 End Class
