@@ -1433,7 +1433,7 @@ Module mdlChilkat
         Dim success As Boolean = ChilkatZIP.UnlockComponent("YOUR_CHILKAT_UNLOCK_CODE")
         If (success = False) Then
             If Not IsNothing(Protokoll) Then
-                Protokoll.WriteErrorEntry("---Fehler beim Initialisieren des Chilkat Zip Moduls: " & ChilkatFTP.LastErrorText)
+                Protokoll.WriteErrorEntry("---Fehler beim Initialisieren des Chilkat Zip Moduls: " & ChilkatZIP.LastErrorText)
             End If
             Return False
         End If

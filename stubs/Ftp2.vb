@@ -211,6 +211,7 @@ Public Class Ftp2
                                                Ziel As New FileStream(LokaleDatei, If(Beginn > 0, FileMode.Append, FileMode.Create))
                                              Uebertragen(Quelle, Ziel, Beginn, Beginn + Quelle.Length, LokaleDatei, False)
                                          End Using
+                                         Abschlussantwort()
                                      End Sub)
     End Function
 
@@ -223,8 +224,15 @@ Public Class Ftp2
                                              Quelle.Position = Beginn
                                              Uebertragen(Quelle, Ziel, Beginn, Quelle.Length, RemoteDatei, True)
                                          End Using
+                                         Abschlussantwort()
                                      End Sub)
     End Function
+
+    ' The server's reply after the data connection of a transfer is closed.
+    Private Sub Abschlussantwort()
+        Dim Antwort As FtpReply = Client.GetReply()
+        If Not Antwort.Success Then Throw New IOException(Antwort.Code & " " & Antwort.Message)
+    End Sub
 
     ' Copies a transfer in blocks and raises the progress events; an abort ends it with an exception.
     Private Sub Uebertragen(Quelle As Stream, Ziel As Stream, Beginn As Long, Gesamt As Long, Pfad As String, Upload As Boolean)

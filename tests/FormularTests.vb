@@ -95,7 +95,7 @@ Public Class FormularTests
         Next
         Ereignis(Fenster.TVFTPFolder, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(Dokumente.Nodes(0), MouseButtons.Left, 1, 0, 0))
         Assert.Equal("/dokumente/archiv", Fenster.txtCurrentDir.Text)
-        Assert.Equal("0 Dateien im Ordner", Fenster.ToolStripStatusAnzahl.Text)
+        Assert.Equal("alt.txt", Fenster.DGVFTPFiles.Rows(0).Cells(0).Value)
     End Sub
 
     <Fact>

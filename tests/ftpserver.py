@@ -10,7 +10,8 @@ root = sys.argv[1] if len(sys.argv) > 1 else os.path.join(tempfile.gettempdir(),
 for folder in ("", "dokumente", "dokumente/archiv", "bilder"):
     os.makedirs(os.path.join(root, folder), exist_ok=True)
 for name, data in (("liesmich.txt", b"Hallo vom FTP Server\n"), ("daten.bin", bytes(range(256)) * 40),
-                   ("dokumente/brief.txt", b"Sehr geehrte Damen und Herren\n"), ("bilder/leer.txt", b"")):
+                   ("dokumente/brief.txt", b"Sehr geehrte Damen und Herren\n"),
+                   ("dokumente/archiv/alt.txt", b"alt\n"), ("bilder/leer.txt", b"")):
     with open(os.path.join(root, name), "wb") as f:
         f.write(data)
 cert = os.path.join(root + "-cert.pem")
