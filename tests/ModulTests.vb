@@ -32,7 +32,7 @@ Public Class ModulTests
         Assert.Equal("/", ChilkatFTP.GetCurrentRemoteDir())
         Assert.Equal("", ChilkatFTP_Verbindung_Trennen())
         Assert.False(ChilkatFTP.IsConnected)
-        Dim Falsch As Chilkat_FTPZugang_Struktur
+        Dim Falsch As New Chilkat_FTPZugang_Struktur
         Falsch.FTP_Benutzername = Benutzer
         Falsch.FTP_Kennwort = "falsch"
         Assert.Contains("Login:", ChilkatFtp_Verbindung_Aufbauen(True, Falsch))
@@ -140,7 +140,7 @@ Public Class ModulTests
         Assert.Equal(File.GetLastWriteTimeUtc(Path.Combine(Serverordner, "liesmich.txt")).ToString("yyyyMMddHHmmss"),
                      NET_FTPGetTimeDate(Benutzer, Kennwort, Link).ToUniversalTime().ToString("yyyyMMddHHmmss"))
         Assert.Equal(New Date(1900, 1, 1), NET_FTPGetTimeDate(Benutzer, Kennwort, Link & ".fehlt"))
-        Dim Zugang As Chilkat_FTPZugang_Struktur
+        Dim Zugang As New Chilkat_FTPZugang_Struktur
         Zugang.FTP_Benutzername = Benutzer
         Zugang.FTP_Kennwort = Kennwort
         Zugang.FTP_Ordneradresse = "ftp://" & Host & ":" & PortOhne & "/"
@@ -190,10 +190,11 @@ Public Class ModulTests
     Sub Lizenz_verweigert_und_protokolliert()
         Dim Datei As String = Path.Combine(Lokal, "protokoll.txt")
         Protokoll = New Protokollierung(Datei)
-        Assert.False(ChilkatSFTP_Unlock_and_initialize())
-        Assert.False(ChilkatHTTP_Unlock_and_initialize())
+        ChilkatFTP.ChangeRemoteDir("/")   ' leaves ChilkatFTP another LastErrorText than the refusal
         Assert.False(ChilkatZIP_Unlock_and_initialize())
         Assert.False(ChilkatGLOB_Unlock_and_initialize())
+        Assert.False(ChilkatHTTP_Unlock_and_initialize())
+        Assert.False(ChilkatSFTP_Unlock_and_initialize())
         Dim Zeilen As String() = File.ReadAllLines(Datei)
         Assert.Equal(4, Zeilen.Length)
         For Each Modul In {"SFTP", "HTTP", "Zip", "Global"}

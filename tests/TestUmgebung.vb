@@ -31,7 +31,7 @@ Module TestUmgebung
         ChilkatFTP.Passive = True
         ChilkatFTP.Ssl = False
         ChilkatFTP.AuthTls = False
-        Dim Zugang As Chilkat_FTPZugang_Struktur
+        Dim Zugang As New Chilkat_FTPZugang_Struktur
         Zugang.FTP_Benutzername = Benutzer
         Zugang.FTP_Kennwort = Kennwort
         Assert.Equal("", ChilkatFtp_Verbindung_Aufbauen(True, Zugang))
