@@ -80,7 +80,7 @@ Public Class Ftp2
     Private Shared Function Fehlercode(ex As Exception) As Integer
         Do While ex IsNot Nothing
             If TypeOf ex Is FtpAuthenticationException Then Return 301
-            If TypeOf ex Is AuthenticationException Then Return 103
+            If TypeOf ex Is AuthenticationException OrElse TypeOf ex Is IOException Then Return 103
             If TypeOf ex Is TimeoutException Then Return 6
             If TypeOf ex Is SocketException Then
                 Select Case DirectCast(ex, SocketException).SocketErrorCode
@@ -94,7 +94,7 @@ Public Class Ftp2
             End If
             ex = ex.InnerException
         Loop
-        Return 103
+        Return 5
     End Function
 
     Private Shared Function Fehlertext(ex As Exception) As String
