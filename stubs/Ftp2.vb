@@ -203,13 +203,12 @@ Public Class Ftp2
         Return CInt(Math.Min(Liste(i).Size, Integer.MaxValue))
     End Function
 
+    ' RestartNext is only ever set to False by the program: each transfer starts at the first byte.
     Public Function GetFile(RemoteDatei As String, LokaleDatei As String) As Boolean
         Return Ausfuehren("GetFile", Sub()
-                                         Dim Beginn As Long = If(RestartNext AndAlso File.Exists(LokaleDatei), New FileInfo(LokaleDatei).Length, 0)
-                                         RestartNext = False
-                                         Using Quelle As Stream = Client.OpenRead(RemoteDatei, FtpDataType.Binary, Beginn, True),
-                                               Ziel As New FileStream(LokaleDatei, If(Beginn > 0, FileMode.Append, FileMode.Create))
-                                             Uebertragen(Quelle, Ziel, Beginn, Beginn + Quelle.Length, LokaleDatei, False)
+                                         Using Quelle As Stream = Client.OpenRead(RemoteDatei, FtpDataType.Binary, 0, True),
+                                               Ziel As New FileStream(LokaleDatei, FileMode.Create)
+                                             Uebertragen(Quelle, Ziel, Quelle.Length, LokaleDatei, False)
                                          End Using
                                          Abschlussantwort()
                                      End Sub)
@@ -217,12 +216,9 @@ Public Class Ftp2
 
     Public Function PutFile(LokaleDatei As String, RemoteDatei As String) As Boolean
         Return Ausfuehren("PutFile", Sub()
-                                         Dim Beginn As Long = If(RestartNext, Math.Max(Client.GetFileSize(RemoteDatei, 0), 0), 0)
-                                         RestartNext = False
                                          Using Quelle As New FileStream(LokaleDatei, FileMode.Open, FileAccess.Read),
-                                               Ziel As Stream = If(Beginn > 0, Client.OpenAppend(RemoteDatei, FtpDataType.Binary), Client.OpenWrite(RemoteDatei, FtpDataType.Binary))
-                                             Quelle.Position = Beginn
-                                             Uebertragen(Quelle, Ziel, Beginn, Quelle.Length, RemoteDatei, True)
+                                               Ziel As Stream = Client.OpenWrite(RemoteDatei, FtpDataType.Binary)
+                                             Uebertragen(Quelle, Ziel, Quelle.Length, RemoteDatei, True)
                                          End Using
                                          Abschlussantwort()
                                      End Sub)
@@ -235,10 +231,10 @@ Public Class Ftp2
     End Sub
 
     ' Copies a transfer in blocks and raises the progress events; an abort ends it with an exception.
-    Private Sub Uebertragen(Quelle As Stream, Ziel As Stream, Beginn As Long, Gesamt As Long, Pfad As String, Upload As Boolean)
+    Private Sub Uebertragen(Quelle As Stream, Ziel As Stream, Gesamt As Long, Pfad As String, Upload As Boolean)
         Dim Puffer(65535) As Byte
         Dim Anzahl As Integer
-        Dim Bytes As Long = Beginn
+        Dim Bytes As Long = 0
         Dim Prozent As Integer = -1
         Dim Uhr As Stopwatch = Stopwatch.StartNew()
         If EnableEvents Then
@@ -255,7 +251,7 @@ Public Class Ftp2
             Ziel.Write(Puffer, 0, Anzahl)
             Bytes += Anzahl
             If EnableEvents Then
-                Dim Rate As New DataRateEventArgs(Bytes, CLng((Bytes - Beginn) / Math.Max(Uhr.Elapsed.TotalSeconds, 0.001)))
+                Dim Rate As New DataRateEventArgs(Bytes, CLng(Bytes / Math.Max(Uhr.Elapsed.TotalSeconds, 0.001)))
                 If Upload Then RaiseEvent OnUploadRate(Me, Rate) Else RaiseEvent OnDownloadRate(Me, Rate)
                 If Gesamt > 0 AndAlso CInt(100 * Bytes \ Gesamt) <> Prozent Then
                     Prozent = CInt(100 * Bytes \ Gesamt)

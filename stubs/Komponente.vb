@@ -5,7 +5,6 @@ Public MustInherit Class Komponente
 
     Public Property LastErrorText As String = ""
     Public Property EnableEvents As Boolean = True
-    Public Property VerboseLogging As Boolean
 
     ' The licence check: no code unlocks this stand-in.
     Public Function UnlockComponent(Freischaltcode As String) As Boolean

@@ -6,6 +6,7 @@ Public Class SshTunnel
     Inherits Komponente
 
     Public Property ConnectTimeoutMs As Integer = 30000
+    Public Property VerboseLogging As Boolean
     Public Property DestHostname As String = ""
     Public Property DestPort As Integer
     Private Host As String = ""
