@@ -37,6 +37,7 @@ Public Class Ftp2
 
     Private Client As FtpClient
     Private Liste As FtpListItem() = {}
+    Private ListenOrdner As String
 
     Private Shared Function Millisekunden(Wert As Integer) As Integer
         Return If(Wert > 0, Wert, 30000)
@@ -151,7 +152,11 @@ Public Class Ftp2
     End Function
 
     Public Function ChangeRemoteDir(Ordner As String) As Boolean
-        Return Ausfuehren("ChangeRemoteDir", Sub() Client.SetWorkingDirectory(Ordner))
+        ' The listing belongs to the current folder: after a change it is listed again when first read.
+        Return Ausfuehren("ChangeRemoteDir", Sub()
+                                                 Client.SetWorkingDirectory(Ordner)
+                                                 If Client.GetWorkingDirectory() <> ListenOrdner Then Liste = Nothing
+                                             End Sub)
     End Function
 
     Public Function CreateRemoteDir(Ordner As String) As Boolean
@@ -179,28 +184,36 @@ Public Class Ftp2
     ' Lists the current remote folder; the Get... members below read that listing.
     Public Function GetDirCount() As Integer
         Liste = {}
-        If Not Ausfuehren("GetDirCount", Sub() Liste = Client.GetListing()) Then Return -1
+        If Not Ausfuehren("GetDirCount", Sub()
+                                             ListenOrdner = Client.GetWorkingDirectory()
+                                             Liste = Client.GetListing()
+                                         End Sub) Then Return -1
         Return Liste.Length
     End Function
 
+    Private Function Eintrag(i As Integer) As FtpListItem
+        If Liste Is Nothing Then GetDirCount()
+        Return Liste(i)
+    End Function
+
     Public Function GetFilename(i As Integer) As String
-        Return Liste(i).Name
+        Return Eintrag(i).Name
     End Function
 
     Public Function GetIsDirectory(i As Integer) As Boolean
-        Return Liste(i).Type = FtpObjectType.Directory
+        Return Eintrag(i).Type = FtpObjectType.Directory
     End Function
 
     Public Function GetPermissions(i As Integer) As String
-        Return Liste(i).RawPermissions
+        Return Eintrag(i).RawPermissions
     End Function
 
     Public Function GetLastModifiedTime(i As Integer) As DateTime
-        Return Liste(i).Modified
+        Return Eintrag(i).Modified
     End Function
 
     Public Function GetSize(i As Integer) As Integer
-        Return CInt(Math.Min(Liste(i).Size, Integer.MaxValue))
+        Return CInt(Math.Min(Eintrag(i).Size, Integer.MaxValue))
     End Function
 
     ' RestartNext is only ever set to False by the program: each transfer starts at the first byte.

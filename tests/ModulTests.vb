@@ -52,10 +52,15 @@ Public Class ModulTests
         Assert.Empty(ChilkatFTP_GetDirList("/fehlt"))
 
         Assert.Equal({"/dokumente/archiv", "/dokumente/brief.txt"}, ChilkatFTP_GetFileAndDirList("/dokumente").OrderBy(Function(n) n).ToArray())
-        Assert.Equal({"/dokumente/archiv", "/dokumente/archiv/alt.txt", "/dokumente/brief.txt"},
-                     ChilkatFTP_GetFileAndDirList("/dokumente", True).OrderBy(Function(n) n).ToArray())
         Assert.Equal({"bilder", "dokumente"}, ChilKatFTP_GetSubDirsList("/").OrderBy(Function(n) n).ToArray())
         Assert.Empty(ChilKatFTP_GetSubDirsList("/fehlt"))
+        ' Two subfolders: whatever order the server lists in, one is read before another entry of its folder.
+        For Each Datei In {"gross.dat", "meier/m.txt", "schulz/s.txt"}
+            Directory.CreateDirectory(Path.GetDirectoryName(AufDemServer(Datei)))
+            File.WriteAllText(AufDemServer(Datei), Datei)
+        Next
+        Assert.Equal({"/gross.dat", "/meier", "/meier/m.txt", "/schulz", "/schulz/s.txt"}.Select(Function(n) Remoteordner & n).ToArray(),
+                     ChilkatFTP_GetFileAndDirList(Remoteordner, True).OrderBy(Function(n) n).ToArray())
     End Sub
 
     <Fact>
