@@ -119,8 +119,7 @@ Public Class FrmChilkatFTPBrowser
         DS.Tables("Dateien").Columns.Add(col)
 
         col = New DataColumn
-        ' This Int32 column holds sizes up to 2,147,483,647 bytes.
-        col.DataType = System.Type.GetType("System.Int32")
+        col.DataType = System.Type.GetType("System.Int64")
         col.ColumnName = "Dateigröße"
         col.ReadOnly = True
         col.Unique = False
@@ -153,8 +152,9 @@ Public Class FrmChilkatFTPBrowser
         DGVFTPFiles.Columns("Datum").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
         DGVFTPFiles.SelectionMode = DataGridViewSelectionMode.FullRowSelect
         DGVFTPFiles.RowHeadersVisible = False
-        ' The first file is preselected so that download works without clicking a row.
-        If DS.Tables("Dateien").Rows.Count > 0 Then txtCurrentFile.Text = DGVFTPFiles.Rows(0).Cells(0).Value.ToString
+        ' The first file is preselected so that download works without clicking a row. A folder
+        ' without files clears the choice.
+        If DS.Tables("Dateien").Rows.Count > 0 Then txtCurrentFile.Text = DGVFTPFiles.Rows(0).Cells(0).Value.ToString Else txtCurrentFile.Text = ""
         ToolStripStatusAnzahl.Text = DS.Tables("Dateien").Rows.Count.ToString & " Dateien im Ordner"
     End Sub
     Private Function FTPVerbinden() As Boolean
@@ -177,11 +177,11 @@ Public Class FrmChilkatFTPBrowser
         ChilkatFTP.Hostname = txtFTPHostname.Text
         ChilkatFTP.Username = txtFTPUSERID.Text
         ChilkatFTP.Password = txtFTPPASSWORD.Text
-        ChilkatFTP.Port = CInt(txtFTPPort.Text)
+        ChilkatFTP.Port = IntegerNotDBNull(txtFTPPort.Text, 21)
         If Not TxtFTPTimeOut.Text.Trim = "" Then
             ChilkatFTP.ConnectTimeout = IntegerNotDBNull(TxtFTPTimeOut.Text, 0)
         Else
-            ChilkatFTP.ConnectTimeout = 30000
+            ChilkatFTP.ConnectTimeout = 30
         End If
         ChilkatFTP.IdleTimeoutMs = 30000
 
@@ -347,11 +347,13 @@ Public Class FrmChilkatFTPBrowser
         End If
         ' The separators are joined first, doubled separators are collapsed next, and forward
         ' slashes become backslashes last. For example, "C:\TEMP\" plus "a.txt" gives
-        ' "C:\TEMP\\a.txt", which becomes "C:\TEMP\a.txt".
+        ' "C:\TEMP\\a.txt", which becomes "C:\TEMP\a.txt". A share path such as "\\server\share"
+        ' gets its leading double backslash back.
         DownloadPfad = txtDownloadfolder.Text & "\" & txtCurrentFile.Text
         DownloadPfad = DownloadPfad.Replace("\\", "\")
         DownloadPfad = DownloadPfad.Replace("//", "/")
         DownloadPfad = DownloadPfad.Replace("/", "\")
+        If txtDownloadfolder.Text.Replace("/", "\").StartsWith("\\") Then DownloadPfad = "\" & DownloadPfad
 
         Dim ZielImOrdner As Boolean
         Try

@@ -68,7 +68,7 @@ Module mdlChilkat
         Public IsDirectory As Boolean
         Public Permissions As String
         Public LastWriteTime As DateTime
-        Public FileLength As Integer
+        Public FileLength As Long
     End Structure
 
     Structure Chilkat_FTPZugang_Struktur
@@ -550,7 +550,7 @@ Module mdlChilkat
                 ChilkatFTP_FTPIMGStream_FileStream =
                 IO.File.Open(Sourcefile, IO.FileMode.Open)
                 ChilkatFTP_FTPIMGStream =
-                      System.Drawing.Image.FromStream(ChilkatFTP_FTPIMGStream_FileStream)
+                      New System.Drawing.Bitmap(System.Drawing.Image.FromStream(ChilkatFTP_FTPIMGStream_FileStream))
                 ChilkatFTP_FTPIMGStream_FileStream.Close()
             Catch exarg As Exception
                 ChilkatFTP_FTPIMGStream = Nothing
@@ -933,6 +933,7 @@ Module mdlChilkat
             ftpRequest.Method = WebRequestMethods.Ftp.GetDateTimestamp
             Dim ftpDate As FtpWebResponse = ftpRequest.GetResponse()
             NET_FTPGetTimeDate = ftpDate.LastModified
+            ftpDate.Close()
 
         Catch ex As Exception
             Meldung = "---Die Uhrzeit der FTP Datei: " & FTPLink & " konnte nicht erkannt werden. " & ex.Message
@@ -1070,7 +1071,7 @@ Module mdlChilkat
 
                     ChilkatFTPDatei.Permissions = ChilkatFTP.GetPermissions(i)
                     ChilkatFTPDatei.LastWriteTime = ChilkatFTP.GetLastModifiedTime(i)
-                    ChilkatFTPDatei.FileLength = ChilkatFTP.GetSize(i)
+                    ChilkatFTPDatei.FileLength = ChilkatFTP.GetSize64(i)
 
                     '### Dafür sorgen, dass nur eindeutige Ergebisse vorhanden sind:
                     If Not FTPListe.Contains(ChilkatFTPDatei) Then
@@ -1947,7 +1948,8 @@ Module mdlChilkat
         '   Den Base64-String als Binärdaten an das BinData-Objekt anhängen.
         Dim Wartende_Bytes As Boolean = ChilkatFile.AppendEncoded(Base64String, "base64")
 
-        Dim success As Boolean = ChilkatFile.WriteFile(Zieldateiname)
+        '   Ungültige Base64-Daten: keine Datei schreiben.
+        Dim success As Boolean = Wartende_Bytes AndAlso ChilkatFile.WriteFile(Zieldateiname)
         If success <> True Then
             If Not IsNothing(Protokoll) Then
                 Protokoll.WriteErrorEntry("Chilkat_Base64ToFile: Fehler beim Erstellen der Datei: " & Zieldateiname)

@@ -54,7 +54,7 @@ Public Class Ftp2
         End If
         Client = New FtpClient(Hostname, If(Username = "", "anonymous", Username), Password, Port)
         With Client.Config
-            .ConnectTimeout = Millisekunden(ConnectTimeout)
+            .ConnectTimeout = Millisekunden(ConnectTimeout * 1000)
             .ReadTimeout = Millisekunden(IdleTimeoutMs)
             .DataConnectionConnectTimeout = .ReadTimeout
             .DataConnectionReadTimeout = .ReadTimeout
@@ -212,8 +212,8 @@ Public Class Ftp2
         Return Eintrag(i).Modified
     End Function
 
-    Public Function GetSize(i As Integer) As Integer
-        Return CInt(Math.Min(Eintrag(i).Size, Integer.MaxValue))
+    Public Function GetSize64(i As Integer) As Long
+        Return Eintrag(i).Size
     End Function
 
     ' RestartNext is only ever set to False by the program: each transfer starts at the first byte.

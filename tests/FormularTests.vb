@@ -18,7 +18,7 @@ Public Class FormularTests
         Fenster.txtFTPUSERID.Text = Benutzer
         Fenster.txtFTPPASSWORD.Text = Passwort
         Fenster.txtFTPPort.Text = Port.ToString
-        Fenster.TxtFTPTimeOut.Text = "5000"
+        Fenster.TxtFTPTimeOut.Text = "5"
         Fenster.ComboFTPSSL.Text = SSL
         Fenster.chkFTPPassiv.Checked = Passiv
         Fenster.cmdVerbinden.PerformClick()
@@ -63,13 +63,17 @@ Public Class FormularTests
     End Sub
 
     <Theory>
-    <InlineData("", PortOhne, Kennwort, "empty hostname", "")>
-    <InlineData(Host, 2999, Kennwort, "Verbindung abgelehnt", "")>
-    <InlineData(Host, PortOhne, "falsch", "Benutzername oder Kennwort falsch", "Login:")>
-    Sub Fehlgeschlagene_Verbindung_zeigt_Grund(Hostname As String, Port As Integer, Passwort As String, Grund As String, Fehlertext As String)
-        Verbinden(Port, "ohne", True, Passwort)
+    <InlineData("", "2121", Kennwort, "empty hostname", "")>
+    <InlineData(Host, "2999", Kennwort, "Verbindung abgelehnt", "")>
+    <InlineData(Host, "", Kennwort, "Verbindung abgelehnt", "")>
+    <InlineData(Host, "2121", "falsch", "Benutzername oder Kennwort falsch", "Login:")>
+    Sub Fehlgeschlagene_Verbindung_zeigt_Grund(Hostname As String, Port As String, Passwort As String, Grund As String, Fehlertext As String)
+        Verbinden(PortOhne, "ohne", True, Passwort)
         Fenster.txtFTPHostname.Text = Hostname
+        Fenster.txtFTPPort.Text = Port
+        Fenster.TxtFTPTimeOut.Text = ""
         Fenster.cmdVerbinden.PerformClick()
+        Assert.Equal(30, ChilkatFTP.ConnectTimeout)
         Assert.True(Fenster.lblMeldung.Visible)
         Assert.StartsWith("Fehler beim Herstellen der FTP Verbindung", Fenster.lblMeldung.Text)
         Assert.Contains(Grund, Fenster.lblMeldung.Text)
@@ -96,6 +100,20 @@ Public Class FormularTests
         Ereignis(Fenster.TVFTPFolder, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(Dokumente.Nodes(0), MouseButtons.Left, 1, 0, 0))
         Assert.Equal("/dokumente/archiv", Fenster.txtCurrentDir.Text)
         Assert.Equal("alt.txt", Fenster.DGVFTPFiles.Rows(0).Cells(0).Value)
+        ' A file of 3 GB, kept sparse on this machine.
+        Dim Gross As String = Path.Combine(Serverordner, "gross-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Gross)
+        Try
+            Using Datei As New FileStream(Path.Combine(Gross, "gross.iso"), FileMode.Create)
+                Datei.SetLength(3L * 1024 * 1024 * 1024)
+            End Using
+            Ereignis(Fenster.TVFTPFolder, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(Fenster.TVFTPFolder.Nodes(0), MouseButtons.Left, 1, 0, 0))
+            Dim Knoten As TreeNode = Fenster.TVFTPFolder.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(k) k.Text = Path.GetFileName(Gross))
+            Ereignis(Fenster.TVFTPFolder, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(Knoten, MouseButtons.Left, 1, 0, 0))
+            Assert.Equal(3L * 1024 * 1024 * 1024, CLng(Fenster.DGVFTPFiles.Rows(0).Cells(1).Value))
+        Finally
+            Directory.Delete(Gross, True)
+        End Try
     End Sub
 
     <Fact>
