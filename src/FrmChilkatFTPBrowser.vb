@@ -214,12 +214,12 @@ Public Class FrmChilkatFTPBrowser
         Catch ex As Exception
             success = False
         End Try
-        Dim pos As Integer
+        Dim Fehlergrund As Integer
         If Not success Then
-            pos = ChilkatFTP.ConnectFailReason
+            Fehlergrund = ChilkatFTP.ConnectFailReason
             Meldung = "Fehler beim Herstellen der FTP Verbindung: " & vbNewLine
             ' A code not listed here adds no reason text, and only LastErrorText follows.
-            Select Case pos
+            Select Case Fehlergrund
                 Case 1 'empty hostname
                     Meldung = Meldung & "empty hostname (kein Hostname angegeben)"
                 Case 2

@@ -896,9 +896,9 @@ Module mdlChilkat
                         '## Vom benutzername bis bei jedem space ein erkennungsmerkmal für eine spalte ist.
 
                         Dim Dateiname As String = Line.Substring(InStrRev(Line, ":") + 3).TrimStart()
-                        Dim Tausch As String = Mid(Line, InStr(Line, ulp.FTP_Benutzername) + Len(ulp.FTP_Benutzername) + 1)
-                        Dim SerieDatenMerge As String = Trim(Mid(Tausch, InStr(Tausch, " ")))
-                        Dim Datadaten As Long = CLng(Left(SerieDatenMerge, InStr(SerieDatenMerge, " ") - 1))
+                        Dim NachBenutzername As String = Mid(Line, InStr(Line, ulp.FTP_Benutzername) + Len(ulp.FTP_Benutzername) + 1)
+                        Dim AbDateigröße As String = Trim(Mid(NachBenutzername, InStr(NachBenutzername, " ")))
+                        Dim Dateigröße As Long = CLng(Left(AbDateigröße, InStr(AbDateigröße, " ") - 1))
 
                     End If
 
@@ -1550,15 +1550,15 @@ Module mdlChilkat
 
 
         Dim kill As Boolean = True
-        Dim accepting_stopped As Boolean
+        Dim success As Boolean
 
         Try
-            accepting_stopped = ChilKatSSHTunnel.StopAccepting(kill)
+            success = ChilKatSSHTunnel.StopAccepting(kill)
         Catch ex As Exception
-            accepting_stopped = False
+            success = False
         End Try
 
-        If Not accepting_stopped Then
+        If Not success Then
             Try
                 FunktionRückgabe = ChilKatSSHTunnel.LastErrorText()
             Catch ex As Exception
@@ -1568,9 +1568,9 @@ Module mdlChilkat
         End If
 
         '########### Alle Clients Trennen:
-        accepting_stopped = ChilKatSSHTunnel.DisconnectAllClients(False)
+        success = ChilKatSSHTunnel.DisconnectAllClients(False)
 
-        If Not accepting_stopped Then
+        If Not success Then
             Try
                 FunktionRückgabe = ChilKatSSHTunnel.LastErrorText()
             Catch ex As Exception
@@ -1582,12 +1582,12 @@ Module mdlChilkat
         '### Nun noch den Tunnel Trennen und dispose.....
 
         Try
-            accepting_stopped = ChilKatSSHTunnel.CloseTunnel(kill)
+            success = ChilKatSSHTunnel.CloseTunnel(kill)
         Catch ex As Exception
-            accepting_stopped = False
+            success = False
         End Try
 
-        If Not accepting_stopped Then
+        If Not success Then
             Try
                 FunktionRückgabe = ChilKatSSHTunnel.LastErrorText()
             Catch ex As Exception
@@ -1946,10 +1946,10 @@ Module mdlChilkat
         Dim ChilkatFile As New Chilkat.BinData
 
         '   Den Base64-String als Binärdaten an das BinData-Objekt anhängen.
-        Dim Wartende_Bytes As Boolean = ChilkatFile.AppendEncoded(Base64String, "base64")
+        Dim Angehängt As Boolean = ChilkatFile.AppendEncoded(Base64String, "base64")
 
         '   Ungültige Base64-Daten: keine Datei schreiben.
-        Dim success As Boolean = Wartende_Bytes AndAlso ChilkatFile.WriteFile(Zieldateiname)
+        Dim success As Boolean = Angehängt AndAlso ChilkatFile.WriteFile(Zieldateiname)
         If success <> True Then
             If Not IsNothing(Protokoll) Then
                 Protokoll.WriteErrorEntry("Chilkat_Base64ToFile: Fehler beim Erstellen der Datei: " & Zieldateiname)
