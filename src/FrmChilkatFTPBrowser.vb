@@ -46,7 +46,6 @@ Public Class FrmChilkatFTPBrowser
             ToolStripStatusVerbunden.Text = "verbunden mit " & txtFTPHostname.Text
             ToolStripStatusAnzahl.Text = ""
             cmdDownload.Enabled = True
-            Dim directories As New List(Of String)
             TVFTPFolder.BeginUpdate()
             'Die Verzeichnisstruktur löschen um sie neu aufzubauen.
             TVFTPFolder.Nodes.Clear()

@@ -1007,8 +1007,6 @@ Module mdlChilkat
 
         ChilkatFTPDatei = Nothing
 
-        '### Liste für die Rekursive Suche erstellen:
-        Dim FTPListe_Rekursiv As New List(Of Chilkat_FTPDatei_struktur)
         Dim FTPAktuellerOrdner As String = ""
 
         If FTPPfadname.Trim = "" Then
