@@ -1,4 +1,4 @@
-' Jobs 1-9: the window FrmChilkatFTPBrowser against the local FTP server.
+' The window FrmChilkatFTPBrowser against the local FTP server.
 Public Class FormularTests
     Implements IDisposable
 

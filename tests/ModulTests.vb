@@ -1,4 +1,4 @@
-' Jobs 10-16 and 18-21: the calls of the module mdlChilkat, against the local FTP server or on temp files.
+' The calls of the module mdlChilkat, against the local FTP server or on temp files.
 Public Class ModulTests
     Implements IDisposable
 

@@ -1,4 +1,4 @@
-' Job 17: the SSH tunnel through the local SSH server (port 2222, set up by .ci/run) to the local FTP server.
+' The SSH tunnel through the local SSH server (port 2222, set up by .ci/run) to the local FTP server.
 Public Class TunnelTests
     Private Shared Function Daten(SSHPort As Integer, SSHKennwort As String) As Chilkat_SSHTunnel_Struktur
         Dim Tunnel As Chilkat_SSHTunnel_Struktur
